@@ -12,6 +12,7 @@ Partial Class frmMain
         Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(frmMain))
         Me.Font = New System.Drawing.Font("Verdana", 8!, System.Drawing.FontStyle.Bold)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.ClientSize = New System.Drawing.Size(240, 294)
         Me.Text = "ixroTia"
     End Sub
 
