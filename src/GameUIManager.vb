@@ -423,6 +423,7 @@ Public Class GameUIManager
                 Me.PlaySound("notify.wav")
                 Me.HighScores.Add("Anonymous", Me.Score)
                 Me._GameState = Display.HighScore
+                OnTableauTermine(EventArgs.Empty)
             End If
             PaintOffBitmap()
         End If
