@@ -62,18 +62,18 @@ Public Class GameUIManager
 
         _Tab = New Tableau(5, 15)
 
-        _sCurrentPath = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location)
+        _sCurrentPath = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location) & System.IO.Path.DirectorySeparatorChar
         ' This is the off-screen buffer that every page is drawn into before it is copied to the
         ' form.
         _oBitmapOff = New Bitmap(246, 302)
-        _oBitmapFond = New Bitmap(_sCurrentPath & System.IO.Path.DirectorySeparatorChar & "fond.gif")
-        _oBitmapScore = New Bitmap(_sCurrentPath & System.IO.Path.DirectorySeparatorChar & "score.gif")
-        _oBitmapLogo = New Bitmap(_sCurrentPath & System.IO.Path.DirectorySeparatorChar & "logo.gif")
-        _oBitmapInit = New Bitmap(_sCurrentPath & System.IO.Path.DirectorySeparatorChar & "init.gif")
-        _oBitmapHOF = New Bitmap(_sCurrentPath & System.IO.Path.DirectorySeparatorChar & "hof.gif")
+        _oBitmapFond = New Bitmap(_sCurrentPath & "fond.gif")
+        _oBitmapScore = New Bitmap(_sCurrentPath & "score.gif")
+        _oBitmapLogo = New Bitmap(_sCurrentPath & "logo.gif")
+        _oBitmapInit = New Bitmap(_sCurrentPath & "init.gif")
+        _oBitmapHOF = New Bitmap(_sCurrentPath & "hof.gif")
 
         For iNum As Int32 = 0 To 4
-            _oBitmaps(iNum) = New Bitmap(_sCurrentPath & System.IO.Path.DirectorySeparatorChar & iNum.ToString & ".gif")
+            _oBitmaps(iNum) = New Bitmap(_sCurrentPath & iNum.ToString & ".gif")
         Next
 
 
@@ -89,7 +89,7 @@ Public Class GameUIManager
         ' The grid sits flush with the bottom of the client area.
         Me._iMargeHaute = Me.FormParent.ClientSize.Height - Me._Tab.Taille * 16
 
-        Me._oHS = New HighScores(_sCurrentPath & System.IO.Path.DirectorySeparatorChar & "Scores.xml")
+        Me._oHS = New HighScores(_sCurrentPath & "Scores.xml")
         PaintOffBitmap()
     End Sub
 
