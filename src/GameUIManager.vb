@@ -347,6 +347,7 @@ Public Class GameUIManager
                 Me._frmParent.Close()
                 Exit Sub
             End If
+            Exit Sub
         End If
 
         ' Any tap on the high-score page returns to the menu.
@@ -417,9 +418,9 @@ Public Class GameUIManager
                 ' DrawPrevScore hides a preview of 0.
                 Me._iPrevScore = (Me._oCellsChecked.Count * (Me._oCellsChecked.Count - 1))
             End If
-            ' When the board reports no more moves, the score is recorded and the high-score page
-            ' is shown. The next tap then returns to the menu.
-            If Not _Tab.IsMoreToCome() Then
+            ' When a clear leaves the board with no more moves, the score is recorded and the
+            ' high-score page is shown. The next tap then returns to the menu.
+            If Not Me.bModeSelect AndAlso Not _Tab.IsMoreToCome() Then
                 Me.PlaySound("notify.wav")
                 Me.HighScores.Add("Anonymous", Me.Score)
                 Me._GameState = Display.HighScore

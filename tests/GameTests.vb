@@ -57,7 +57,7 @@ Public Class GameTests
         Dim g As Graphics = _frm.CreateGraphics
         Dim iLine As Int32 = CInt(g.MeasureString("Score", _frm.Font).Height)
         g.Dispose()
-        Tap(5 + iLine \ 2, iLine * (iBox + 1) + 7 - iBox + iLine \ 2)
+        Tap(5 + iLine \ 2, iLine * (iBox + 1) + 4 + 2 * iBox + iLine \ 2)
     End Sub
 
     Private Function ClearLargestGroup() As Int32
@@ -95,7 +95,7 @@ Public Class GameTests
     End Sub
 
     <Fact>
-    Public Sub GameOver_RecordsTheScore_RaisesTableauTermine_AndShowsTheHighScores()
+    Public Sub GameOver_RecordsTheScoreOnce_RaisesTableauTermine_AndShowsTheHighScores()
         Dim oSenders As New ArrayList
         AddHandler _game.TableauTermine, Sub(sender, e) oSenders.Add(sender)
         Dim iBefore() As Int32 = _game.HighScores.Items.Cast(Of Score).Select(Function(o) o.Score).ToArray
@@ -111,6 +111,11 @@ Public Class GameTests
         Assert.Equal(iBefore.Sum + iGain, _game.HighScores.Items.Cast(Of Score).Sum(Function(o) o.Score))
         Tap(120, 200)
         Assert.Equal(GameUIManager.Display.Accueil, State)
+        ' Back on the finished board, a tap records nothing more.
+        TapMenu(2)
+        TapCell(Board.Cells(0, 0))
+        Assert.Equal(GameUIManager.Display.Game, State)
+        Assert.Single(oSenders)
     End Sub
 
     <Fact>
@@ -129,9 +134,14 @@ Public Class GameTests
     End Sub
 
     <Fact>
-    Public Sub Menu_WithScoreZero_OffersNoReturnToGame_AndQuitCloses()
+    Public Sub Menu_IgnoresTapsOffItsEntries_OffersNoReturnToGameAtScoreZero_AndQuitCloses()
         TapMenu(0)
         TapLogo()
+        ' A group lies under the menu's empty lower part; two taps there must not clear it.
+        Board.Cells(0, 1).Color = Board.Cells(0, 0).Color
+        TapCell(Board.Cells(0, 0))
+        TapCell(Board.Cells(0, 0))
+        Assert.Equal(0, _game.Score)
         TapMenu(2)
         Assert.True(_frm.IsDisposed)
     End Sub
