@@ -44,6 +44,7 @@ Public Class HighScores
             For i = 0 To _oDS.Tables(0).Rows.Count - 1
                 Dim oRow As DataRow = _oDS.Tables(0).Rows(i)
                 Dim sc As New Score(CType(oRow.Item("Score"), Int32), CType(oRow.Item("DateOccur"), DateTime))
+                sc.Name = CType(oRow.Item("Name"), String)
                 list(i) = sc
             Next
 

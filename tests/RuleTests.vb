@@ -101,13 +101,15 @@ Public Class HighScoresTests
     End Sub
 
     <Fact>
-    Public Sub Add_StoresOnlyAboveTheLowest_OverwritingIt_AndTheFileIsReadBackHighestFirst()
+    Public Sub Add_StoresOnlyAboveTheLowest_OverwritingIt_AndTheFileIsReadBackHighestFirstWithNames()
         Dim oHS As New HighScores(_sFile)
         Assert.False(oHS.Add("a", 500))
         Assert.True(oHS.Add("b", 600))
         Assert.True(oHS.Add("c", 700))
         Assert.False(New HighScores(_sFile).Add("d", 400))
-        Assert.Equal({700, 600, 500, 500, 500}, Scores(New HighScores(_sFile)))
+        Dim oBack As New HighScores(_sFile)
+        Assert.Equal({700, 600, 500, 500, 500}, Scores(oBack))
+        Assert.Equal({"c", "b", "Anonymous"}, oBack.Items.Cast(Of Score).Take(3).Select(Function(o) o.Name))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
