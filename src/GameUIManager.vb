@@ -187,6 +187,8 @@ Public Class GameUIManager
         End While
         grAnimFrm.Dispose()
         grAnimOff.Dispose()
+        bmpInitHaut.Dispose()
+        bmpGameBas.Dispose()
         Me._GameState = Display.Game
         Me.PaintOffBitmap()
     End Sub
@@ -262,7 +264,7 @@ Public Class GameUIManager
         DrawCheckBox(g, New Rectangle(5, iSmallSize + 2 + 2, iSmallSize, iSmallSize), Color.White, Me._bViewBestScore)
         g.DrawString("View best score", FormParent.Font, Me._oWhiteBrush, 5 + iSmallSize + 2, iSmallSize + 2 + 2)
         Me.oRectFViewBestScore.X = 5
-        Me.oRectFViewBestScore.Y = iSmallSize + 5 + 2
+        Me.oRectFViewBestScore.Y = iSmallSize + 2 + 2
         Me.oRectFViewBestScore.Width = iSmallSize
         Me.oRectFViewBestScore.Height = iSmallSize
 
@@ -302,7 +304,7 @@ Public Class GameUIManager
         Dim sBuf As String
         For Each oScore As Score In Me.HighScores.Items
             sBuf = oScore.Score.ToString
-            sBuf = sBuf & " : " & oScore.DateOccur.ToString("dd/MM hh:mm")
+            sBuf = sBuf & " : " & oScore.DateOccur.ToString("dd/MM HH:mm")
             yPos += (DrawTextCentered(sBuf, g, oFont, oBrush, 120, yPos, Nothing).Height + ySpace)
         Next
         If Me.Score <> 0 Then
