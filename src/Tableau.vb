@@ -60,12 +60,12 @@ Public Class Tableau
             Next
         Next
 
-        For i1 As Int32 = 0 To nColor - 1
+        For iColor As Int32 = 0 To nColor - 1
             For j As Int32 = 0 To iAvCase - 1
                 ' Picking from the list and then removing the pick colors every cell exactly once.
                 Dim r As Int32 = random.Next(0, list.Count)
 
-                CType(list.Item(r), Cell).Color = i1
+                CType(list.Item(r), Cell).Color = iColor
                 list.RemoveAt(r)
 
             Next
@@ -135,8 +135,8 @@ Public Class Tableau
 
         CheckNextCells(iRow, iCol, Me.Cells(iRow, iCol).Color, oRet)
 
-        For Each iCell As Cell In oRet
-            iCell.Checked = False
+        For Each oCell As Cell In oRet
+            oCell.Checked = False
         Next
 
         If oRet.Count = 1 Then
@@ -189,8 +189,8 @@ Public Class Tableau
 
     Public Sub DeleteCells(ByVal oArrayList As ArrayList)
 
-        For Each iCell As Cell In oArrayList
-            iCell.Color = -1
+        For Each oCell As Cell In oArrayList
+            oCell.Color = -1
         Next
 
         ReorganizeTableau()
@@ -248,7 +248,7 @@ Public Class Tableau
         For c As Int32 = 0 To Taille - 1
             If Me.Cells(0, c).Color = -1 Then
                 For ii = c + 1 To Taille - 1
-                    If CType(Me.Cells(0, ii), Cell).Color <> -1 Then
+                    If Me.Cells(0, ii).Color <> -1 Then
                         MoveColonne(ii, c)
                         Exit For
                     End If
