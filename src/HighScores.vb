@@ -60,9 +60,9 @@ Public Class HighScores
     Private Function getMinRow() As DataRow
         Dim oRowMin As DataRow = _oDS.Tables(0).Rows(0)
 
-        For Each i As DataRow In _oDS.Tables(0).Rows
-            If CType(i.Item("Score"), Int32) < CType(oRowMin.Item("Score"), Int32) Then
-                oRowMin = i
+        For Each oRow As DataRow In _oDS.Tables(0).Rows
+            If CType(oRow.Item("Score"), Int32) < CType(oRowMin.Item("Score"), Int32) Then
+                oRowMin = oRow
             End If
         Next
 
@@ -74,8 +74,6 @@ Public Class HighScores
     ''' rewritten on each entry. Returns True when stored.
     ''' </summary>
     Public Function Add(ByVal sName As String, ByVal iScore As Int32) As Boolean
-
-        Dim b As Boolean = False
 
         Dim oMinRow As DataRow = getMinRow()
 
