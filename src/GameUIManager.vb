@@ -196,14 +196,14 @@ Public Class GameUIManager
     Private Sub DrawPageGame(ByVal g As Graphics)
         Dim iPosX, iPosY As Int32
         g.DrawImage(Me._oBitmapFond, 0, 0)
-        For iCol As Int32 = 0 To _Tab.Taille - 1
-            For iRow As Int32 = 0 To _Tab.Taille - 1
+        For iRow As Int32 = 0 To _Tab.Taille - 1
+            For iCol As Int32 = 0 To _Tab.Taille - 1
                 ' A colour of -1 marks an empty cell. Any other colour indexes _oBitmaps, so it
                 ' must be 0 to 4.
-                If _Tab.Cells(iCol, iRow).Color <> -1 Then
-                    iPosX = (_Tab.Taille - iRow - 1) * 16 + Me._iMargeGauche
-                    iPosY = (_Tab.Taille - iCol - 1) * 16 + Me._iMargeHaute
-                    g.DrawImage(_oBitmaps(_Tab.Cells(iCol, iRow).Color), New Rectangle(iPosX, iPosY, 16, 16), 0, 0, 16, 16, GraphicsUnit.Pixel, _oImgAttrib)
+                If _Tab.Cells(iRow, iCol).Color <> -1 Then
+                    iPosX = (_Tab.Taille - iCol - 1) * 16 + Me._iMargeGauche
+                    iPosY = (_Tab.Taille - iRow - 1) * 16 + Me._iMargeHaute
+                    g.DrawImage(_oBitmaps(_Tab.Cells(iRow, iCol).Color), New Rectangle(iPosX, iPosY, 16, 16), 0, 0, 16, 16, GraphicsUnit.Pixel, _oImgAttrib)
                 End If
             Next
         Next
