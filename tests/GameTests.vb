@@ -40,12 +40,17 @@ Public Class GameTests
         Tap((14 - oCell.Col) * 16 + 9, (14 - oCell.Row) * 16 + 62)
     End Sub
 
+    Private Function LineHeight(ByVal oFont As Font) As Single
+        Using g As Graphics = _frm.CreateGraphics
+            Return g.MeasureString("Score", oFont).Height
+        End Using
+    End Function
+
     ' Menu items are centred at x=120 from y=130, one line of Verdana 15 bold and 5 px apart.
     Private Sub TapMenu(ByVal iItem As Int32)
-        Dim g As Graphics = _frm.CreateGraphics
-        Dim fLine As Single = g.MeasureString("New", New Font("Verdana", 15, FontStyle.Bold)).Height
-        g.Dispose()
-        Tap(120, CInt(130 + iItem * (fLine + 5)))
+        Using oFont As New Font("Verdana", 15, FontStyle.Bold)
+            Tap(120, CInt(130 + iItem * (LineHeight(oFont) + 5)))
+        End Using
     End Sub
 
     Private Sub TapLogo()
@@ -54,9 +59,7 @@ Public Class GameTests
 
     ' Tap 0 is "View best score", 1 is "Playsounds": boxes one text line high, from x=5.
     Private Sub TapCheckBox(ByVal iBox As Int32)
-        Dim g As Graphics = _frm.CreateGraphics
-        Dim iLine As Int32 = CInt(g.MeasureString("Score", _frm.Font).Height)
-        g.Dispose()
+        Dim iLine As Int32 = CInt(LineHeight(_frm.Font))
         Tap(5 + iLine \ 2, iLine * (iBox + 1) + 4 + 2 * iBox + iLine \ 2)
     End Sub
 
